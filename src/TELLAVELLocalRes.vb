@@ -1,6 +1,6 @@
 ''' <summary>
 ''' Wraps one settings store chosen at open time: an ini file through the Win32 profile calls, or a
-''' password-protected .res database through TELLAVELDbOperation. Every accessor throws until
+''' password-protected .res database through GBSDbOperation. Every accessor throws until
 ''' OpenResFile succeeds.
 ''' </summary>
 Public Class TELLAVELLocalRes
@@ -22,7 +22,7 @@ Public Class TELLAVELLocalRes
     Dim mblnClassError As Boolean = True
     Dim mblnIniFileFound As Boolean = False
 
-    Private mdatResource As TELLAVELDbOperation
+    Private mdatResource As GBSDbOperation
 
     ''' <summary>
     ''' The "A" entry points marshal strings as ANSI, so text outside the system code page may not
@@ -345,7 +345,7 @@ ErrCls:
             ' Reuses the database object if present; CloseDB clears it, so a reopen after closing
             ' builds a new one.
             If mdatResource Is Nothing Then
-                mdatResource = New TELLAVELDbOperation
+                mdatResource = New GBSDbOperation
             End If
 
             Try
