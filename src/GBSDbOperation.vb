@@ -1574,12 +1574,12 @@ ExitHandler:
   ''' This is the ANSI Win32 INI reader. nSize is the buffer size in characters.
   ''' </summary>
   Private Declare Ansi Function GetPrivateProfileString Lib "kernel32" Alias "GetPrivateProfileStringA" ( _
-   ByVal lpApplicationname As String, _
-   ByVal lpKeyName As String, _
-   ByVal lpDefault As String, _
+   <MarshalAs(UnmanagedType.LPStr)> ByVal lpApplicationname As String, _
+   <MarshalAs(UnmanagedType.LPStr)> ByVal lpKeyName As String, _
+   <MarshalAs(UnmanagedType.LPStr)> ByVal lpDefault As String, _
    ByVal lpReturnedString As StringBuilder, _
    ByVal nSize As Integer, _
-   ByVal lpFileName As String _
+   <MarshalAs(UnmanagedType.LPStr)> ByVal lpFileName As String _
    ) As Integer
 
   Private Function LoadINISetting(ByVal vGBSServerINI As String, _

@@ -1,0 +1,30 @@
+Imports Microsoft.Data.Sqlite
+
+''' <summary>
+''' Makes the files the tests open, each test in a new lowercase folder under the temp folder.
+''' </summary>
+Module Store
+
+    Function NewFolder() As String
+        Dim vFolder As String = Path.Combine(Path.GetTempPath(), "pndat03-" & Guid.NewGuid.ToString("n"))
+        Directory.CreateDirectory(vFolder)
+        Return vFolder
+    End Function
+
+    ''' <summary>Makes the SQLite file vFile and runs vSQL in it.</summary>
+    Function MakeDb(ByVal vFile As String, ByVal vSQL As String) As String
+        Using vDb As New SqliteConnection("Data Source=" & vFile & ";Pooling=False")
+            vDb.Open()
+            Using vCommand As New SqliteCommand(vSQL, vDb)
+                vCommand.ExecuteNonQuery()
+            End Using
+        End Using
+        Return vFile
+    End Function
+
+    ''' <summary>Makes a resource database from src/SharedResource.sql, then runs vSQL in it.</summary>
+    Function MakeRes(ByVal vFile As String, ByVal vSQL As String) As String
+        Return MakeDb(vFile, File.ReadAllText(Path.Combine(AppContext.BaseDirectory, "SharedResource.sql")) & vSQL)
+    End Function
+
+End Module
