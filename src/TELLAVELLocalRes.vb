@@ -195,7 +195,6 @@ EndAdd:
             ' OpenResFile is called again.
             mblnClassError = True
             mblnNotOpen = True
-            mstrResult = Nothing
 
             On Error GoTo 0
 
@@ -315,8 +314,8 @@ ErrCls:
         Else
             ' The shared copy lives in a MultiRes folder beside the file, e.g.
             ' "c:\app\MultiRes\data.ini".
-            vFirstDotPos = vResourceFile.LastIndexOf("\")
-            vShareResPath = vResourceFile.Substring(0, vFirstDotPos) & "\MultiRes\"
+            vFirstDotPos = vResourceFile.LastIndexOf(System.IO.Path.DirectorySeparatorChar)
+            vShareResPath = vResourceFile.Substring(0, vFirstDotPos) & System.IO.Path.DirectorySeparatorChar & "MultiRes" & System.IO.Path.DirectorySeparatorChar
 
             vShareIniFile = vShareResPath & vIniFile.Substring(vFirstDotPos + 1)
             ' A shared ini is preferred; the shared .res is copied only when no shared ini exists.

@@ -18,6 +18,8 @@ Namespace System.Data.OleDb
         Return MyBase.ConnectionString
       End Get
       Set(ByVal value As String)
+        ' SqliteConnection's constructor sets an empty string.
+        If String.IsNullOrEmpty(value) Then Return
         Dim vParts As DbConnectionStringBuilder = Parts(value)
         Dim vFile As String = vParts("Data Source")
         If vParts("Provider").ToString.StartsWith("SQLOLEDB") Then vFile = CatalogFile(vFile, vParts("Initial Catalog"))

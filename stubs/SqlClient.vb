@@ -11,6 +11,8 @@ Namespace System.Data.SqlClient
         Return MyBase.ConnectionString
       End Get
       Set(ByVal value As String)
+        ' SqliteConnection's constructor sets an empty string.
+        If String.IsNullOrEmpty(value) Then Return
         Dim vParts As DbConnectionStringBuilder = Parts(value)
         MyBase.ConnectionString = FileConnectionString(CatalogFile(vParts("Data Source"), vParts("Initial Catalog")))
       End Set
