@@ -1,3 +1,5 @@
+Imports System.Security.Cryptography
+Imports System.Text
 Imports Microsoft.Data.Sqlite
 
 ''' <summary>
@@ -25,6 +27,17 @@ Module Store
     ''' <summary>Makes a resource database from src/SharedResource.sql, then runs vSQL in it.</summary>
     Function MakeRes(ByVal vFile As String, ByVal vSQL As String) As String
         Return MakeDb(vFile, File.ReadAllText(Path.Combine(AppContext.BaseDirectory, "SharedResource.sql")) & vSQL)
+    End Function
+
+    ''' <summary>
+    ''' Encrypts vText as an ini's DbPassword is kept, for clsCryptography.DecryptData to read.
+    ''' </summary>
+    Function Encrypt(ByVal vText As String) As String
+        Dim vHash() As Byte = SHA384.HashData(Encoding.UTF8.GetBytes("PnDat03 shared resource"))
+        Using vDes As TripleDES = TripleDES.Create()
+            vDes.Key = vHash.Take(24).ToArray
+            Return Convert.ToBase64String(vDes.EncryptCbc(Encoding.UTF8.GetBytes(vText), vHash.Skip(24).Take(8).ToArray))
+        End Using
     End Function
 
 End Module
