@@ -927,18 +927,18 @@ ExitHandler:
           End If
         Case "servername"
           prp_DbServer = vCnStrSection
-        ' A blank dbpath falls back to vAppPath. A backslash is appended unless the path already
-        ' ends in "\" or ":". For example, "C:\Data" becomes "C:\Data\", while a bare drive such
-        ' as "D:" is left as it is. If both are blank, dbPath stays empty and DbName is used on
-        ' its own.
+        ' A blank dbpath falls back to vAppPath. The path separator is appended unless the path
+        ' already ends in it or in ":". For example, "C:\Data" becomes "C:\Data\" and "/data"
+        ' becomes "/data/", while a bare drive such as "D:" is left as it is. If both are blank,
+        ' dbPath stays empty and DbName is used on its own.
         Case "dbpath"
           If vCnStrSection.Length = 0 Then
             vCnStrSection = vAppPath.Trim
           End If
           If vCnStrSection.Length > 0 Then
-            If vCnStrSection.EndsWith("\") = False Then
+            If vCnStrSection.EndsWith(Path.DirectorySeparatorChar) = False Then
               If vCnStrSection.EndsWith(":") = False Then
-                vCnStrSection = vCnStrSection & "\"
+                vCnStrSection = vCnStrSection & Path.DirectorySeparatorChar
               End If
             End If
           End If
@@ -979,7 +979,7 @@ ExitHandler:
       ' connections are checked here too, so an MV section still needs dbtype 1 or 2 to get past
       ' this point.
       Case Else
-        Beep()
+        Console.Beep()
         prp_GetLastErrorCode = vbObjectError
         prp_Exception = New ApplicationException("Invalid Database Type in Resource File. System quit.")
         GoTo ExitHandler
