@@ -8,15 +8,17 @@ Public Class GBSDbOperationDbTests
 
     ''' <summary>
     ''' A resource database whose sections describe the Access database app.mdb and the SQL Server
-    ''' database app in the test's folder, both holding the Customer table.
+    ''' database app in the test's folder, both holding the Customer table, and the MV database mv.
     ''' </summary>
     Public Sub New()
         MakeDb(Path.Combine(mFolder, "app.mdb"), mTable)
         MakeDb(Path.Combine(mFolder, "app.db"), mTable)
+        MakeDb(Path.Combine(mFolder, "mv.db"), "CREATE TABLE CUSTOMER (CTYNO TEXT, CONO TEXT, NAME TEXT);")
         Assert.True(mDb.OpenResFile(MakeRes(Path.Combine(mFolder, "app.res"),
             "INSERT INTO SectionKey VALUES ('Access', 'DbType', '1'), ('Access', 'dbpath', '" & mFolder & "'), ('Access', 'dbname', 'app.mdb')," &
             "('AppAccess', 'dbtype', '1'), ('AppAccess', 'dbpath', ''), ('AppAccess', 'dbname', 'app.mdb')," &
             "('Sql', 'dbtype', '2'), ('Sql', 'servername', '" & mFolder & "'), ('Sql', 'dbname', 'app'), ('Sql', 'userid', 'sa'), ('Sql', 'password', 'pw')," &
+            "('Mv', 'dbtype', '2'), ('Mv', 'servername', '" & mFolder & "'), ('Mv', 'dbname', 'mv'), ('Mv', 'userid', 'u'), ('Mv', 'password', 'p'), ('Mv', 'timeout', '30')," &
             "('NoType', 'dbname', 'app.mdb'), ('OtherType', 'dbtype', '3'), ('Missing', 'dbtype', '1'), ('Missing', 'dbname', 'none.mdb');"), ""))
     End Sub
 
@@ -99,6 +101,71 @@ Public Class GBSDbOperationDbTests
         Assert.True(mDb.OpenResFile(Path.Combine(mFolder, "app.res"), ""))
         Assert.True(mDb.MakeConnection("Sql"))
         Assert.True(mDb.ExecuteSQL("DELETE FROM Customer"))
+    End Sub
+
+    <Fact>
+    Public Sub MakeConnection_ToAnMVDatabaseRunsStatementsAndQueriesUntilCloseDB()
+        Dim vDS As DataSet = Nothing
+        Dim vDT As DataTable = Nothing
+        Assert.True(mDb.MakeConnection(mFolder, "Mv", True))
+        Assert.True(mDb.IsMvDb)
+        Assert.Equal(30, mDb.DbTimeOut)
+
+        Assert.True(mDb.ExecuteSQL("INSERT INTO CUSTOMER VALUES ('01', '02', 'Ann')", "ADDCUST"))
+        Assert.True(mDb.OpenRs(vDS, "SELECT * FROM CUSTOMER", "GETCUST"))
+        Assert.Equal("GETCUST:1", Names(vDS))
+        Assert.True(mDb.OpenRs(vDS, "SELECT * FROM CUSTOMER", {"Customers"}, "GETCUST"))
+        Assert.Equal("Customers:1", Names(vDS))
+        Assert.True(mDb.OpenRs(vDT, "SELECT NAME FROM CUSTOMER", "Names", "GETCUST"))
+        Assert.Equal("Ann", vDT.Rows(0)("NAME").ToString)
+
+        Assert.False(mDb.OpenRs(vDS, "SELECT * FROM NOWHERE", "GETCUST"))
+        Assert.Equal(1, mDb.GetLastErrorCode)
+        Assert.Contains("NOWHERE", mDb.GetLastException.Message)
+
+        mDb.CloseDB()
+        Assert.False(mDb.DbConnected)
+        Assert.False(mDb.ExecuteSQL("DELETE FROM CUSTOMER", "DELCUST"))
+    End Sub
+
+    <Fact>
+    Public Sub ExecuteSQL_WritesTablesToTheMVFiles()
+        Dim vDS As DataSet = Nothing
+        Assert.True(mDb.MakeConnection(mFolder, "Mv", True))
+        Dim vNames As New DataTable("CUSTOMER")
+        vNames.Columns.Add("NAME")
+        vNames.Rows.Add("Ann")
+
+        Assert.True(mDb.ExecuteSQL(vNames.Copy, "CUSTOMER", "CTYNO=01;CONO=02"))
+        Assert.True(mDb.ExecuteSQL(vDS, vNames.Copy, "CUSTOMER", "CTYNO=03;CONO=04"))
+        Assert.Equal("CUSTOMER:2", Names(vDS))
+        Dim vBob As New DataSet
+        vBob.Tables.Add(vNames.Copy)
+        vBob.Tables(0).Rows(0)("NAME") = "Bob"
+        Assert.True(mDb.ExecuteSQL(vBob))
+
+        Assert.True(mDb.OpenRs(vDS, "SELECT IFNULL(CTYNO, '') || IFNULL(CONO, '') || NAME FROM CUSTOMER ORDER BY ROWID", "GETCUST"))
+        Assert.Equal({"0102Ann", "0304Ann", "Bob"}, vDS.Tables(0).Rows.Cast(Of DataRow).Select(Function(vRow) vRow(0).ToString))
+    End Sub
+
+    <Fact>
+    Public Sub TheMVAndThePlainOverloadsRefuseTheOtherKindOfConnection()
+        Dim vDS As DataSet = Nothing
+        Dim vDT As DataTable = Nothing
+        Assert.True(mDb.MakeConnection(mFolder, "Mv", True))
+        For Each vRan As Boolean In {mDb.ExecuteSQL("DELETE FROM CUSTOMER"), mDb.OpenRs(vDS, "SELECT 1"),
+                                     mDb.OpenRs(vDS, "SELECT 1", {"One"}), mDb.OpenRs(vDT, "SELECT 1", "One")}
+            Assert.False(vRan)
+            Assert.Equal("This method is not applicable for MV database.", mDb.GetLastException.Message)
+        Next
+
+        Assert.True(mDb.MakeConnection("Access"))
+        Assert.False(mDb.IsMvDb)
+        For Each vRan As Boolean In {mDb.ExecuteSQL(vDS, New DataTable, "CUSTOMER", ""), mDb.ExecuteSQL(New DataSet),
+                                     mDb.ExecuteSQL(New DataTable, "CUSTOMER", ""), mDb.ExecuteSQL("DELETE FROM Customer", "DELCUST")}
+            Assert.False(vRan)
+            Assert.Equal("This method is applicable for MV database only.", mDb.GetLastException.Message)
+        Next
     End Sub
 
 End Class
