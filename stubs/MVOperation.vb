@@ -20,51 +20,33 @@ Namespace GBSMV01
 
     ' Runs the statement vSQL.
     Public Function Execute(ByVal vProcName As String, ByVal vSQL As String) As Boolean
-      Try
-        Call New SqliteCommand(vSQL, mDb).ExecuteNonQuery()
-        Return True
-      Catch ex As SqliteException
-        Record(ex)
-        Throw
-      End Try
+      Return Run(Sub() Call New SqliteCommand(vSQL, mDb).ExecuteNonQuery())
     End Function
 
     ' Runs the query vSQL and gives its rows as the table vProcName.
     Public Function Execute(ByVal vProcName As String, ByVal vSQL As String, ByRef rDS As DataSet) As Boolean
-      Try
-        Fill(New SqliteCommand(vSQL, mDb), rDS, vProcName)
-        Return True
-      Catch ex As SqliteException
-        Record(ex)
-        Throw
-      End Try
+      Dim vDS As DataSet = rDS
+      Return Run(Sub() Fill(New SqliteCommand(vSQL, mDb), vDS, vProcName))
     End Function
 
     ' Writes vDT's rows into the file vFile, vParams ("NAME=VALUE;NAME=VALUE") giving those fields
     ' on every row; rDS then gets the file's rows.
     Public Function Execute(ByVal vDT As DataTable, ByVal vFile As String, ByVal vParams As String, Optional ByRef rDS As DataSet = Nothing) As Boolean
-      Try
-        Insert(vDT, vFile, vParams)
-        rDS = New DataSet
-        Fill(New SqliteCommand("SELECT * FROM [" & vFile & "]", mDb), rDS, vFile)
-        Return True
-      Catch ex As SqliteException
-        Record(ex)
-        Throw
-      End Try
+      Dim vDS As New DataSet
+      rDS = vDS
+      Return Run(Sub()
+                   Insert(vDT, vFile, vParams)
+                   Fill(New SqliteCommand("SELECT * FROM [" & vFile & "]", mDb), vDS, vFile)
+                 End Sub)
     End Function
 
     ' Writes each table's rows into the file of its name.
     Public Function Execute(ByVal vDS As DataSet) As Boolean
-      Try
-        For Each vDT As DataTable In vDS.Tables
-          Insert(vDT, vDT.TableName, "")
-        Next
-        Return True
-      Catch ex As SqliteException
-        Record(ex)
-        Throw
-      End Try
+      Return Run(Sub()
+                   For Each vDT As DataTable In vDS.Tables
+                     Insert(vDT, vDT.TableName, "")
+                   Next
+                 End Sub)
     End Function
 
     Public Sub CloseConnection()
@@ -76,12 +58,18 @@ Namespace GBSMV01
     End Sub
 
     Private Function Connect(ByVal vFile As String) As Boolean
+      mDb = New SqliteConnection(FileConnectionString(vFile))
+      Return Run(AddressOf mDb.Open)
+    End Function
+
+    ' Runs vWork; a failure sets LastErrorCode and LastException, then throws.
+    Private Function Run(ByVal vWork As Action) As Boolean
       Try
-        mDb = New SqliteConnection(FileConnectionString(vFile))
-        mDb.Open()
+        vWork()
         Return True
       Catch ex As SqliteException
-        Record(ex)
+        LastErrorCode = ex.SqliteErrorCode
+        LastException = ex
         Throw
       End Try
     End Function
@@ -102,11 +90,6 @@ Namespace GBSMV01
         Next
         vCommand.ExecuteNonQuery()
       Next
-    End Sub
-
-    Private Sub Record(ByVal ex As SqliteException)
-      LastErrorCode = ex.SqliteErrorCode
-      LastException = ex
     End Sub
 
   End Class

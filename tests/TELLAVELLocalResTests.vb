@@ -3,6 +3,17 @@ Public Class TELLAVELLocalResTests
     Private Const mIni As String = "[Main]" & vbCrLf & "Name = Demo" & vbCrLf & "port=8080" & vbCrLf
     Private Const mRows As String = "INSERT INTO SectionKey VALUES ('Main', 'Name', 'FromRes');"
 
+    Private ReadOnly mFolder As String = NewFolder()
+    Private ReadOnly mIniFile As String = Path.Combine(mFolder, "app.ini")
+    Private ReadOnly mResFile As String = Path.Combine(mFolder, "data.res")
+
+    ''' <summary>app.ini and app.res, and data.res with no ini beside it, in the test's folder.</summary>
+    Public Sub New()
+        File.WriteAllText(mIniFile, mIni)
+        MakeRes(Path.Combine(mFolder, "app.res"), mRows)
+        MakeRes(mResFile, mRows)
+    End Sub
+
     Private Function Open(ByVal vFile As String) As TELLAVELLocalRes
         Dim vRes As New TELLAVELLocalRes
         Assert.True(vRes.OpenResFile(vFile, "secret"))
@@ -17,50 +28,42 @@ Public Class TELLAVELLocalResTests
 
     <Fact>
     Public Sub OpenResFile_PrefersTheIniAndGetResValueReadsIt()
-        Dim vFolder As String = NewFolder()
-        File.WriteAllText(Path.Combine(vFolder, "app.ini"), mIni)
-        MakeRes(Path.Combine(vFolder, "app.res"), mRows)
-
-        Dim vRes As TELLAVELLocalRes = Open(Path.Combine(vFolder, "app.cfg"))
+        Dim vRes As TELLAVELLocalRes = Open(Path.Combine(mFolder, "app.cfg"))
 
         Assert.Equal(TELLAVELLocalRes.ResType.resIni, vRes.ResourceType)
-        Assert.Equal(Path.Combine(vFolder, "app.ini"), vRes.ResourceName)
+        Assert.Equal(mIniFile, vRes.ResourceName)
         Assert.Equal("Demo", Read(vRes, "main", "NAME"))
         Assert.Equal("8080", Read(vRes, "Main", "Port"))
     End Sub
 
     <Fact>
     Public Sub OpenResFile_OpensTheResWhenThereIsNoIni()
-        Dim vFolder As String = NewFolder()
-        MakeRes(Path.Combine(vFolder, "app.res"), mRows)
-
-        Dim vRes As TELLAVELLocalRes = Open(Path.Combine(vFolder, "app.cfg"))
+        Dim vRes As TELLAVELLocalRes = Open(Path.Combine(mFolder, "data.cfg"))
 
         Assert.Equal(TELLAVELLocalRes.ResType.resRes, vRes.ResourceType)
-        Assert.Equal(Path.Combine(vFolder, "app.res"), vRes.ResourceName)
+        Assert.Equal(mResFile, vRes.ResourceName)
         Assert.Equal("FromRes", Read(vRes, "Main", "Name"))
     End Sub
 
     <Fact>
     Public Sub OpenResFile_CopiesTheSharedIniBeforeTheSharedRes()
-        Dim vFolder As String = NewFolder()
-        Dim vShared As String = Directory.CreateDirectory(Path.Combine(vFolder, "MultiRes")).FullName
-        File.WriteAllText(Path.Combine(vShared, "app.ini"), mIni)
-        MakeRes(Path.Combine(vShared, "app.res"), mRows)
+        Dim vShared As String = Directory.CreateDirectory(Path.Combine(mFolder, "MultiRes")).FullName
+        File.WriteAllText(Path.Combine(vShared, "shared.ini"), mIni)
+        MakeRes(Path.Combine(vShared, "shared.res"), mRows)
         MakeRes(Path.Combine(vShared, "other.res"), mRows)
 
-        Assert.Equal("Demo", Read(Open(Path.Combine(vFolder, "app.cfg")), "Main", "Name"))
-        Assert.True(File.Exists(Path.Combine(vFolder, "app.ini")))
-        Assert.False(File.Exists(Path.Combine(vFolder, "app.res")))
+        Assert.Equal("Demo", Read(Open(Path.Combine(mFolder, "shared.cfg")), "Main", "Name"))
+        Assert.True(File.Exists(Path.Combine(mFolder, "shared.ini")))
+        Assert.False(File.Exists(Path.Combine(mFolder, "shared.res")))
 
-        Dim vRes As TELLAVELLocalRes = Open(Path.Combine(vFolder, "other.cfg"))
+        Dim vRes As TELLAVELLocalRes = Open(Path.Combine(mFolder, "other.cfg"))
         Assert.Equal(TELLAVELLocalRes.ResType.resRes, vRes.ResourceType)
         Assert.Equal("FromRes", Read(vRes, "Main", "Name"))
     End Sub
 
     <Fact>
     Public Sub OpenResFile_WithNeitherFileAnywhereNamesBoth()
-        Dim vBase As String = Path.Combine(NewFolder(), "app")
+        Dim vBase As String = Path.Combine(mFolder, "none")
 
         Dim vError As ApplicationException = Assert.Throws(Of ApplicationException)(Sub() Call New TELLAVELLocalRes().OpenResFile(vBase & ".cfg", ""))
 
@@ -70,11 +73,7 @@ Public Class TELLAVELLocalResTests
 
     <Fact>
     Public Sub GetResValue_ThrowsForAMissingKeyInAnIniAndInARes()
-        Dim vFolder As String = NewFolder()
-        File.WriteAllText(Path.Combine(vFolder, "app.ini"), mIni)
-        MakeRes(Path.Combine(vFolder, "data.res"), mRows)
-
-        For Each vRes As TELLAVELLocalRes In {Open(Path.Combine(vFolder, "app.ini")), Open(Path.Combine(vFolder, "data.res"))}
+        For Each vRes As TELLAVELLocalRes In {Open(mIniFile), Open(mResFile)}
             Assert.Throws(Of ApplicationException)(Function() vRes.GetResValue("Main", "Missing", ""))
             Assert.Throws(Of ApplicationException)(Function() vRes.GetResValue("Missing", "Name", ""))
         Next
@@ -82,11 +81,7 @@ Public Class TELLAVELLocalResTests
 
     <Fact>
     Public Sub SetResValueAndAddResValue_WriteAnIniAndARes()
-        Dim vFolder As String = NewFolder()
-        File.WriteAllText(Path.Combine(vFolder, "app.ini"), mIni)
-        MakeRes(Path.Combine(vFolder, "data.res"), mRows)
-
-        For Each vFile As String In {Path.Combine(vFolder, "app.ini"), Path.Combine(vFolder, "data.res")}
+        For Each vFile As String In {mIniFile, mResFile}
             Dim vRes As TELLAVELLocalRes = Open(vFile)
             Assert.True(vRes.SetResValue("Main", "Name", "Changed"))
             Assert.True(vRes.AddResValue(" Extra ", " Colour ", " blue "))
@@ -100,24 +95,17 @@ Public Class TELLAVELLocalResTests
 
     <Fact>
     Public Sub AddSection_WritesAnIniAndARes()
-        Dim vFolder As String = NewFolder()
-        Dim vIni As String = Path.Combine(vFolder, "app.ini")
-        File.WriteAllText(vIni, mIni)
-        MakeRes(Path.Combine(vFolder, "data.res"), mRows)
+        Assert.True(Open(mIniFile).AddSection("Added"))
+        Assert.Contains("[Added]", File.ReadAllText(mIniFile))
 
-        Assert.True(Open(vIni).AddSection("Added"))
-        Assert.Contains("[Added]", File.ReadAllText(vIni))
-
-        Dim vRes As TELLAVELLocalRes = Open(Path.Combine(vFolder, "data.res"))
+        Dim vRes As TELLAVELLocalRes = Open(mResFile)
         Assert.True(vRes.AddSection("Added"))
         Assert.False(vRes.AddSection("Added"))
     End Sub
 
     <Fact>
     Public Sub CloseDB_StopsTheAccessorsUntilOpenResFileRunsAgain()
-        Dim vIni As String = Path.Combine(NewFolder(), "app.ini")
-        File.WriteAllText(vIni, mIni)
-        Dim vRes As TELLAVELLocalRes = Open(vIni)
+        Dim vRes As TELLAVELLocalRes = Open(mIniFile)
 
         vRes.CloseDB()
 
@@ -126,7 +114,7 @@ Public Class TELLAVELLocalResTests
                                      Sub() vRes.AddResValue("Main", "Name", "x"), Sub() vRes.AddSection("Main")}
             Assert.Equal("Resource file not open yet.", Assert.Throws(Of ApplicationException)(vCall).Message)
         Next
-        Assert.True(vRes.OpenResFile(vIni, ""))
+        Assert.True(vRes.OpenResFile(mIniFile, ""))
         Assert.Equal("Demo", Read(vRes, "Main", "Name"))
     End Sub
 
