@@ -19,7 +19,8 @@ Public Class GBSDbOperationDbTests
             "('AppAccess', 'dbtype', '1'), ('AppAccess', 'dbpath', ''), ('AppAccess', 'dbname', 'app.mdb')," &
             "('Sql', 'dbtype', '2'), ('Sql', 'servername', '" & mFolder & "'), ('Sql', 'dbname', 'app'), ('Sql', 'userid', 'sa'), ('Sql', 'password', 'pw')," &
             "('Mv', 'dbtype', '2'), ('Mv', 'servername', '" & mFolder & "'), ('Mv', 'dbname', 'mv'), ('Mv', 'userid', 'u'), ('Mv', 'password', 'p'), ('Mv', 'timeout', '30')," &
-            "('NoType', 'dbname', 'app.mdb'), ('OtherType', 'dbtype', '3'), ('Missing', 'dbtype', '1'), ('Missing', 'dbname', 'none.mdb');"), ""))
+            "('NoType', 'dbname', 'app.mdb'), ('OtherType', 'dbtype', '3'), ('Missing', 'dbtype', '1'), ('Missing', 'dbname', 'none.mdb')," &
+            "('SqlMissing', 'dbtype', '2'), ('SqlMissing', 'servername', '" & mFolder & "'), ('SqlMissing', 'dbname', 'none');"), ""))
     End Sub
 
     Private Function Names(ByVal vDS As DataSet) As String
@@ -48,9 +49,11 @@ Public Class GBSDbOperationDbTests
             Assert.Equal("Invalid Database Type in Resource File. System quit.", mDb.GetLastException.Message)
         Next
 
-        Assert.False(mDb.MakeConnection(mFolder, "Missing"))
-        Assert.False(mDb.DbConnected)
-        Assert.Equal(14, mDb.GetLastErrorCode)
+        For Each vSection As String In {"Missing", "SqlMissing"}
+            Assert.False(mDb.MakeConnection(mFolder, vSection))
+            Assert.False(mDb.DbConnected)
+            Assert.Equal(14, mDb.GetLastErrorCode)
+        Next
     End Sub
 
     <Fact>
