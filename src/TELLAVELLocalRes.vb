@@ -340,6 +340,7 @@ ErrCls:
 
         ElseIf System.IO.File.Exists(vResFile) Then
             LocalResFile = vResFile
+            mblnIniFileFound = False
 
             ' Reuses the database object if present; CloseDB clears it, so a reopen after closing
             ' builds a new one.

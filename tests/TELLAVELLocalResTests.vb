@@ -116,6 +116,11 @@ Public Class TELLAVELLocalResTests
         Next
         Assert.True(vRes.OpenResFile(mIniFile, ""))
         Assert.Equal("Demo", Read(vRes, "Main", "Name"))
+
+        vRes.CloseDB()
+        Assert.True(vRes.OpenResFile(mResFile, "secret"))
+        Assert.Equal(TELLAVELLocalRes.ResType.resRes, vRes.ResourceType)
+        Assert.Equal("FromRes", Read(vRes, "Main", "Name"))
     End Sub
 
 End Class
