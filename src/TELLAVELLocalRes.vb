@@ -43,7 +43,7 @@ Public Class TELLAVELLocalRes
       (<MarshalAs(UnmanagedType.LPStr)> ByVal lpAppName As String, _
        <MarshalAs(UnmanagedType.LPStr)> ByVal lpString As String, _
        <MarshalAs(UnmanagedType.LPStr)> ByVal lpFileName As String) _
-       As Long
+       As Integer
 
     Public Function AddResValue( _
         ByVal SectionName As String, _

@@ -148,7 +148,7 @@ int WritePrivateProfileStringA(const char *section, const char *key, const char 
 }
 
 /* pairs holds "key=value" strings one after another, each ended by a null, the list by another. */
-long long WritePrivateProfileSectionA(const char *section, const char *pairs, const char *file)
+int WritePrivateProfileSectionA(const char *section, const char *pairs, const char *file)
 {
     Profile p;
     int header, at;
