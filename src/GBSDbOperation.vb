@@ -1287,7 +1287,9 @@ closeAndReadFromResourceFile:
     If IsMvDb Then
       ' working with MV database.
       Try
-        If MVDb.Execute(vMVStoredProcName, vSQL, rDS) Then
+        If Not MVDb.Execute(vMVStoredProcName, vSQL, rDS) Then
+          prp_GetLastErrorCode = vbObjectError
+          prp_Exception = MVDb.LastException
         End If
       Catch ex As Exception
         ' On an exception, the error details come from MVDb's own LastErrorCode and LastException
