@@ -1003,10 +1003,11 @@ ExitHandler:
             prp_MVChannel += 1
           End If
         End If
-        MVDb.MakeConnection(prp_MVChannel)
+        If Not MVDb.MakeConnection(prp_MVChannel) Then prp_GetLastErrorCode = vbObjectError
       Else
-        MVDb.MakeConnection(prp_DbServer, prp_DbUserID, prp_DbPassword, prp_DbName, False, prp_DbTimeOut)
+        If Not MVDb.MakeConnection(prp_DbServer, prp_DbUserID, prp_DbPassword, prp_DbName, False, prp_DbTimeOut) Then prp_GetLastErrorCode = vbObjectError
       End If
+      If GotError Then prp_Exception = MVDb.LastException
 
     ElseIf DbType = 1 Then
       ' working with MS Access database.
