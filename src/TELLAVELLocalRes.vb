@@ -58,9 +58,6 @@ Public Class TELLAVELLocalRes
 
         Dim vRet As Integer
         Dim vRetVal As Boolean = False
-        Dim vError As String = ""
-
-        Dim vRetBoolean As Boolean
 
         Err.Clear()
         ' These checks run before On Error is set, so they throw straight to the caller rather
@@ -83,8 +80,7 @@ Public Class TELLAVELLocalRes
                 vRetVal = (vRet <> 0)
 
             Else
-                vRetBoolean = mdatResource.AddResValue(SectionName.Trim, SectionKey.Trim, KeyValue.Trim)
-                vRetVal = vRetBoolean
+                vRetVal = mdatResource.AddResValue(SectionName.Trim, SectionKey.Trim, KeyValue.Trim)
             End If
 
         End With
@@ -121,9 +117,6 @@ EndAdd:
 
         Dim vRet As Integer
         Dim vRetVal As Boolean = False
-        Dim vError As String = ""
-
-        Dim vRetBoolean As Boolean
 
         If mblnNotOpen Then
             Throw New ApplicationException("Resource file not open yet.")
@@ -138,16 +131,13 @@ EndAdd:
             On Error GoTo ErrCls
 
             If mblnIniFileFound Then
-                Dim vTempStr As String = ""
-
                 ' Writing an empty section body replaces the whole section, so on the ini path an
                 ' existing section with this name loses all its keys.
-                vRet = CInt(WritePrivateProfileSection(SectionName, vTempStr, LocalResFile))
+                vRet = WritePrivateProfileSection(SectionName, "", LocalResFile)
                 vRetVal = (vRet <> 0)
 
             Else
-                vRetBoolean = mdatResource.AddSection(SectionName.Trim)
-                vRetVal = vRetBoolean
+                vRetVal = mdatResource.AddSection(SectionName.Trim)
 
             End If
 
@@ -284,8 +274,6 @@ ErrCls:
         Dim vShareIniFile As String = ""
         Dim vShareResFile As String = ""
 
-        Dim vRetBoolean As Boolean
-
         ' An open instance returns True without looking at the new path or password.
         If Not mblnNotOpen Then
             Return True
@@ -349,8 +337,7 @@ ErrCls:
             End If
 
             Try
-                vRetBoolean = mdatResource.OpenResFile(LocalResFile, vPassword)
-                OpenResFile = vRetBoolean
+                OpenResFile = mdatResource.OpenResFile(LocalResFile, vPassword)
             Catch ex As Exception
                 Throw ex
             End Try
@@ -409,8 +396,6 @@ ErrCls:
         Dim vRet As Integer
         Dim vRetVal As Boolean = False
 
-        Dim vRetBoolean As Boolean
-
         Err.Clear()
         If mblnNotOpen Then
             Throw New ApplicationException("Resource file not open yet.")
@@ -430,8 +415,7 @@ ErrCls:
                 vRetVal = (vRet <> 0)
 
             Else
-                vRetBoolean = mdatResource.SetResValue(vSectionName, vSectionKey, rKeyValue)
-                vRetVal = vRetBoolean
+                vRetVal = mdatResource.SetResValue(vSectionName, vSectionKey, rKeyValue)
 
             End If
         End With
