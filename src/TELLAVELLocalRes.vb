@@ -267,7 +267,7 @@ ErrCls:
             As Boolean
 
         Dim vBaseName As String = ""
-        Dim vFirstDotPos As Integer
+        Dim vLastPos As Integer
         Dim vIniFile As String = ""
         Dim vResFile As String = ""
         Dim vShareResPath As String = ""
@@ -287,9 +287,9 @@ ErrCls:
 
         ' Strips only the last extension, e.g. "c:\app\data.cfg" gives "c:\app\data", then
         ' "c:\app\data.ini" and "c:\app\data.res". A dot at index 0 is kept as part of the name.
-        vFirstDotPos = vResourceFile.LastIndexOf(".")
-        If vFirstDotPos > 0 Then
-            vBaseName = vResourceFile.Substring(0, vFirstDotPos)
+        vLastPos = vResourceFile.LastIndexOf(".")
+        If vLastPos > 0 Then
+            vBaseName = vResourceFile.Substring(0, vLastPos)
         Else
             vBaseName = vResourceFile
 
@@ -302,17 +302,17 @@ ErrCls:
         Else
             ' The shared copy lives in a MultiRes folder beside the file, e.g.
             ' "c:\app\MultiRes\data.ini".
-            vFirstDotPos = vResourceFile.LastIndexOf(System.IO.Path.DirectorySeparatorChar)
-            vShareResPath = vResourceFile.Substring(0, vFirstDotPos) & System.IO.Path.DirectorySeparatorChar & "MultiRes" & System.IO.Path.DirectorySeparatorChar
+            vLastPos = vResourceFile.LastIndexOf(System.IO.Path.DirectorySeparatorChar)
+            vShareResPath = vResourceFile.Substring(0, vLastPos) & System.IO.Path.DirectorySeparatorChar & "MultiRes" & System.IO.Path.DirectorySeparatorChar
 
-            vShareIniFile = vShareResPath & vIniFile.Substring(vFirstDotPos + 1)
+            vShareIniFile = vShareResPath & vIniFile.Substring(vLastPos + 1)
             ' A shared ini is preferred; the shared .res is copied only when no shared ini exists.
             ' This runs only when neither local file exists, so File.Copy has nothing to
             ' overwrite.
             If System.IO.File.Exists(vShareIniFile) Then
                 System.IO.File.Copy(vShareIniFile, vIniFile)
             Else
-                vShareResFile = vShareResPath & vResFile.Substring(vFirstDotPos + 1)
+                vShareResFile = vShareResPath & vResFile.Substring(vLastPos + 1)
                 If System.IO.File.Exists(vShareResFile) Then
                     System.IO.File.Copy(vShareResFile, vResFile)
                 End If
