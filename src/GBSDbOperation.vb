@@ -552,7 +552,6 @@ ExitHandler:
     ' The caller's data set is released before the call, so its old contents are gone whatever the
     ' outcome. The caller receives whatever MVDb.Execute leaves in rDS.
     Dim RetVal As Boolean = False
-    Dim S As String = ""
 
     'first release the dataset.
     Try
@@ -890,11 +889,10 @@ ExitHandler:
   Public Function MakeConnection(ByVal vAppPath As String, ByVal vSectionName As String, ByVal vIsMVDb As Boolean) As Boolean
     ' Requires a successful OpenResFile, because the connection settings are read from the
     ' in-memory resource table.
-    Dim cstring, newconstr, toNum, dbPath, vCnStrSection As String
+    Dim newconstr, toNum, dbPath, vCnStrSection As String
     Dim TheRows() As DataRow
     Dim I As Integer
 
-    cstring = ""
     newconstr = ""
     dbPath = ""
     toNum = ""
@@ -1272,8 +1270,6 @@ closeAndReadFromResourceFile:
   '08/26/13		 Check rDS to see if it is not Nothing. If it is not then release it.
   '*****************************************************************
   Public Function OpenRs(ByRef rDS As DataSet, ByVal vSQL As String, ByVal vMVStoredProcName As String) As Boolean
-    Dim S As String = ""
-
     prp_GetLastErrorCode = 0
 
 
@@ -1474,7 +1470,6 @@ ExitHandler:
     Dim dsTmp As DataSet = Nothing
     Dim blRet As Boolean = False
 
-    blRet = False
     ' dsTmp starts as Nothing; the called overload creates the data set.
     blRet = OpenRs(dsTmp, vSQL, strTable, vMVStoredProcName)
 
