@@ -889,13 +889,13 @@ ExitHandler:
   Public Function MakeConnection(ByVal vAppPath As String, ByVal vSectionName As String, ByVal vIsMVDb As Boolean) As Boolean
     ' Requires a successful OpenResFile, because the connection settings are read from the
     ' in-memory resource table.
-    Dim newconstr, toNum, dbPath, vCnStrSection As String
+    Dim newconstr, keyName, dbPath, vCnStrSection As String
     Dim TheRows() As DataRow
     Dim I As Integer
 
     newconstr = ""
     dbPath = ""
-    toNum = ""
+    keyName = ""
     vCnStrSection = ""
     prp_GetLastErrorCode = 0
 
@@ -915,10 +915,10 @@ ExitHandler:
     For I = 0 To TheRows.Length - 1
       ' Keys are matched after trimming and lower-casing, so "DbType" and " dbtype " both match.
       ' Values are used exactly as stored, without trimming.
-      toNum = "" & TheRows(I).Item("SectionKey")
-      toNum = toNum.Trim.ToLower
+      keyName = "" & TheRows(I).Item("SectionKey")
+      keyName = keyName.Trim.ToLower
       vCnStrSection = "" & TheRows(I).Item("KeyValue")
-      Select Case toNum
+      Select Case keyName
         Case "dbtype"
           If IsNumeric(vCnStrSection) Then
             prp_DbType = Integer.Parse(vCnStrSection)
