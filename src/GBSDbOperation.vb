@@ -1081,7 +1081,7 @@ ExitHandler:
     Dim MyAdapter As OleDbDataAdapter
     Dim MyConnection As OleDbConnection
     Dim ResDS As DataSet
-    Dim sDestFile, sSourceFolder, sSourceFile As String
+    Dim sSourceFile, sSourceFolder, sFileName As String
     Dim excErr As Exception
     Dim excError As OleDbException
     Dim excError1 As OleDbException
@@ -1100,10 +1100,10 @@ ExitHandler:
     If Not File.Exists(vResourceFile) Then
       ' Check file is in multires folder
       sSourceFolder = Path.Combine(Path.GetDirectoryName(vResourceFile), "multires")
-      sSourceFile = Path.GetFileName(vResourceFile)
-      sDestFile = Path.Combine(sSourceFolder, sSourceFile)
-      If File.Exists(sDestFile) Then
-        File.Copy(sDestFile, vResourceFile)
+      sFileName = Path.GetFileName(vResourceFile)
+      sSourceFile = Path.Combine(sSourceFolder, sFileName)
+      If File.Exists(sSourceFile) Then
+        File.Copy(sSourceFile, vResourceFile)
       Else
         prp_GetLastErrorCode = vbObjectError
         prp_Exception = New ApplicationException("File (" & vResourceFile & ") not Found!!")
