@@ -1125,7 +1125,7 @@ ExitHandler:
         ' so it is reported below as "Unable to open resource file".
         ResDbPassword = myInfo.DecryptData(LoadINISetting(vResourceFile, "SharedResource", "DbPassword", ""))
       Catch excErr
-        GoTo closeAndReadFromFields
+        GoTo ErrHandler
       End Try
       ResDbUser = LoadINISetting(vResourceFile, "SharedResource", "UserID", "")
       ResDbServer = LoadINISetting(vResourceFile, "SharedResource", "ServerName", "")
@@ -1140,7 +1140,7 @@ ExitHandler:
       MyConnection.Dispose()
       prp_GetLastErrorCode = excError.Errors(0).NativeError
       prp_Exception = excError
-      GoTo closeAndReadFromFields
+      GoTo ErrHandler
     End Try
 
     ResDS = New DataSet
@@ -1158,7 +1158,7 @@ ExitHandler:
         MyConnection.Dispose()
         prp_GetLastErrorCode = excError1.Errors(0).NativeError
         prp_Exception = excError1
-        GoTo closeAndReadFromFields
+        GoTo ErrHandler
       End Try
       MyAdapter.Dispose()
       MyConnection.Close()
@@ -1167,21 +1167,21 @@ ExitHandler:
         ResDataTable = ResDS.Tables("SectionKey")
         ResDS.Dispose()
       Else
-        GoTo closeAndReadFromFields
+        GoTo ErrHandler
       End If
     End With
-    GoTo closeAndReadFromResourceFile
+    GoTo ExitHandler
 
 ' Every failure path ends here. If no provider code was recorded, a vbObjectError code and a
 ' generic message are set.
-closeAndReadFromFields:
+ErrHandler:
     ResDataTable = Nothing
     If prp_GetLastErrorCode = 0 Then
       prp_GetLastErrorCode = vbObjectError
       prp_Exception = New ApplicationException("Unable to open resource file (" & vResourceFile & ").")
     End If
 
-closeAndReadFromResourceFile:
+ExitHandler:
     myInfo = Nothing
     MyConnection = Nothing
     MyAdapter = Nothing
